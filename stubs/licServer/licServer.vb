@@ -56,6 +56,7 @@ Public Module licServer
         Dim body As String
         If soapCall IsNot Nothing AndAlso soapCall.LocalName = "license_soap_activate" AndAlso soapCall.NamespaceURI = ServiceNs Then
             LastRequest = New String() {soapCall("licensekey", ServiceNs)?.InnerText, soapCall("machinecode", ServiceNs)?.InnerText, soapCall("sku", ServiceNs)?.InnerText}
+            Console.WriteLine("license_soap_activate(" & String.Join(", ", LastRequest) & ") -> " & Refused)
             context.Response.StatusCode = 200
             body = "<license_soap_activateResponse xmlns=""" & ServiceNs & """><license_soap_activateResult>" & Refused & "</license_soap_activateResult></license_soap_activateResponse>"
         Else
