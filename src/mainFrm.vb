@@ -785,7 +785,7 @@ out:
         allwcs = Directory.GetDirectories(datapath)
         For sin = 0 To UBound(allwcs)
             dirname = allwcs(sin)
-            dirname = dirname.Replace(datapath & "\", "")
+            dirname = Path.GetFileName(dirname)
             If dirname.Length = 32 And dirname <> "00000000000000000000000000000000" Then
                 counter += 1
             End If
@@ -797,7 +797,7 @@ out:
             Dim lstidx As Int16 = 0
             For sin = 0 To UBound(allwcs)
                 dirname = allwcs(sin)
-                dirname = dirname.Replace(datapath & "\", "")
+                dirname = Path.GetFileName(dirname)
                 If dirname.Length = 32 And dirname <> "00000000000000000000000000000000" Then
 
                     LIW(lstidx) = New ListViewItem
