@@ -67,11 +67,11 @@ Public Class wcIntelligientAnalysis
                     ' never get a slot and never advance recrdCnt.
                     If wcRecover.wcPgAnalysis(recrdCnt) Is Nothing Then
                         wcRecover.wcPgAnalysis(recrdCnt) = New wcPageAnalysis
-                        wcRecover.wcPgAnalysis(recrdCnt).pg_nbr = xmlPg.Attributes.Item("pg_nbr").Value
-                        wcRecover.wcPgAnalysis(recrdCnt).table_name = xmlPg.Attributes.Item("table_name").Value
+                        wcRecover.wcPgAnalysis(recrdCnt).pg_nbr = xmlPg.Attributes.ItemOf("pg_nbr").Value
+                        wcRecover.wcPgAnalysis(recrdCnt).table_name = xmlPg.Attributes.ItemOf("table_name").Value
                         ' The page's user_name attribute seeds the contact. getChatRoomUserName
                         ' may overwrite it for group pages.
-                        If xmlPg.Attributes.Item("user_name").Value <> "" Then wcRecover.wcPgAnalysis(recrdCnt).contact = xmlPg.Attributes.Item("user_name").Value
+                        If xmlPg.Attributes.ItemOf("user_name").Value <> "" Then wcRecover.wcPgAnalysis(recrdCnt).contact = xmlPg.Attributes.ItemOf("user_name").Value
                     End If
 
                     lstItem = xmlRcrd.ChildNodes(4).ChildNodes.Item(1).InnerText
@@ -200,30 +200,31 @@ Public Class wcIntelligientAnalysis
         Try
             For ai = 0 To UBound(wcRecover.wcPgAnalysis)
                 ' Group pages: the speaker prefix is looked up in every chatroom's own table. The
-                ' first chatroom that has a message starting with it becomes the contact.
+                ' first chatroom that has a message starting with it becomes the contact, and the
+                ' pass goes on with the next page.
                 If wcRecover.wcPgAnalysis(ai).pg_type = 1 Then
                     xmlPg = xmlPageSet.SelectSingleNode("/pageset/page[@pg_nbr=" & wcRecover.wcPgAnalysis(ai).pg_nbr & "]")
                     For Each xmlRcrd In xmlPg.ChildNodes
                         Dim msg As String = xmlRcrd.ChildNodes(4).ChildNodes(1).InnerText
                         Dim reg As New System.Text.RegularExpressions.Regex("([^<>:]+):.*")
-                        Dim speaker As String = reg.Replace(msg, "\0")
+                        Dim speaker As String = reg.Match(msg).Groups(1).Value
                         If speaker <> "" Then
                             Dim tb_chatroom As New System.Data.SQLite.SQLiteCommand
                             Dim db = New System.Data.SQLite.SQLiteConnection("Data Source=" & FilePath)
                             db.Open()
                             tb_chatroom.Connection = db
-                            tb_chatroom.CommandText = "select * from Friend where UsrName like '*@chatroom' and LastChatTime>0"
+                            tb_chatroom.CommandText = "select * from Friend where UsrName like '%@chatroom' and LastChatTime>0"
                             Dim chatrooms As System.Data.SQLite.SQLiteDataReader = tb_chatroom.ExecuteReader
                             While chatrooms.Read
                                 Dim get_contact As New System.Data.SQLite.SQLiteCommand
                                 get_contact.Connection = db
                                 ' Each contact's messages live in a table named "Chat_" plus the
                                 ' MD5 hex of its UsrName.
-                                get_contact.CommandText = "select count(*) from Chat_" & GetMd5Hash(chatrooms.GetString(chatrooms.GetOrdinal("UsrName"))) & " where Message Like @speaker || ':*'"
+                                get_contact.CommandText = "select count(*) from Chat_" & GetMd5Hash(chatrooms.GetString(chatrooms.GetOrdinal("UsrName"))) & " where Message Like @speaker || ':%'"
                                 get_contact.Parameters.AddWithValue("@speaker", speaker)
                                 If get_contact.ExecuteScalar > 0 Then
                                     wcRecover.wcPgAnalysis(ai).contact = chatrooms.GetString(chatrooms.GetOrdinal("UsrName"))
-                                    Exit Function
+                                    GoTo NextPage
                                 End If
                                 get_contact.Dispose()
                             End While

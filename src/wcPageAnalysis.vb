@@ -1,6 +1,3 @@
-Option Explicit On
-Option Strict On
-
 ''' <summary>
 ''' What the analysis learns of one recovered page: its records' time range, its kind and the
 ''' contact it is guessed to belong to, and its place in a chain of pages of one conversation.
@@ -8,7 +5,7 @@ Option Strict On
 Public Class wcPageAnalysis
     Public pg_nbr As Long
     Public table_name As String
-    Public contact As String
+    Public contact As String = "" ' "" until a contact is known; contactAnalysis3 passes it to Contains
     Public pg_type As Integer ' 0 one-to-one, 1 group
     Public record_count As Integer
     Public min_time As Long

@@ -1,6 +1,3 @@
-Option Explicit On
-Option Strict On
-
 ''' <summary>A friend with a chat, and the time range of the messages still in its table.</summary>
 Public Class wcUserInfo
     Public UsrName As String
