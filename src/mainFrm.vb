@@ -446,7 +446,7 @@ out:
                     If Row.lSerial_type(ColumnCount) >= 12 And Row.lSerial_type(ColumnCount) Mod 2 = 0 Then
                         l = (Row.lSerial_type(ColumnCount) - 12) / 2
                         Text_utf8_len = l
-                        Dim text_bytes(l) As Byte
+                        Dim text_bytes(l - 1) As Byte
                         Dim i_str As Integer
                         For i_str = 0 To l - 1
                             text_bytes(i_str) = concat_bytes_big_than_payload(Startposstream + i_str)
@@ -462,7 +462,7 @@ out:
                     If Row.lSerial_type(ColumnCount) >= 13 And Row.lSerial_type(ColumnCount) Mod 2 = 1 Then
                         l = (Row.lSerial_type(ColumnCount) - 13) / 2
                         Text_utf8_len = l
-                        Dim text_bytes(l) As Byte
+                        Dim text_bytes(l - 1) As Byte
                         Dim i_str As Integer
                         For i_str = 0 To l - 1
                             text_bytes(i_str) = concat_bytes_big_than_payload(Startposstream + i_str)

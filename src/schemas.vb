@@ -74,9 +74,14 @@ Public Class schemas
                 For i As Integer = 2 To layouts(st).header_len
                     record_end = record_end + bodyLen(serials(i))
                 Next
-                For text_len = 0 To 57
-                    If record_end + text_len = block_end Then Exit For
-                    If record_end + text_len < block_end AndAlso readHeader(st, fb, record_end + text_len, block_end, next_serials, 0) <> -1 Then Exit For
+                ' The next record's header is sought closest to its cell's start first: found
+                ' further in, it would be the same header seen from a cell start too early.
+                For next_h As Integer = 2 To 6
+                    For text_len = 0 To 57
+                        If record_end + text_len = block_end Then Exit For
+                        If record_end + text_len < block_end AndAlso headerAt(st, fb, record_end + text_len, next_h, block_end, next_serials) <> -1 Then Exit For
+                    Next
+                    If text_len <= 57 Then Exit For
                 Next
                 If text_len > 57 Then Exit Do
                 serials(1) = 13 + 2 * text_len

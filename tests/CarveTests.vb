@@ -22,15 +22,16 @@ Public Class CarveTests
         ' Message 2 is long enough that its payload-length varint takes 2 bytes.
         Dim long2 As String = StrDup(60, "话")
         Using cn = OpenDb(db)
-            For Each name In {"alice", "bob", "carol", "dave", "erin", "frank"}
+            For Each name In {"alice", "bob", "carol", "dave", "erin", "frank", "gina", "hugo", "ivan"}
                 AddFriend(cn, name, name.ToUpper(), If(name = "erin", 2, 1))
             Next
             For i As Integer = 1 To 6
                 AddMessage(cn, "alice", 1500000000 + i, "message " & i & If(i = 2, long2, ""), des:=i Mod 2)
             Next
             ' Cells lie in reverse order of insertion. Freeing dave before erin leaves an older
-            ' freeblock header on dave's cell; freeing message 5 before 4 leaves 4 its cell header.
-            For Each sql In {"DELETE FROM Friend WHERE UsrName='bob'", "DELETE FROM Friend WHERE UsrName='dave'", "DELETE FROM Friend WHERE UsrName='erin'"}
+            ' freeblock header on dave's cell; freeing hugo before gina leaves gina its cell header, to
+            ' be found where hugo's lost UsrName ends; freeing message 5 before 4 leaves 4 its cell header.
+            For Each sql In {"DELETE FROM Friend WHERE UsrName='bob'", "DELETE FROM Friend WHERE UsrName='dave'", "DELETE FROM Friend WHERE UsrName='erin'", "DELETE FROM Friend WHERE UsrName='hugo'", "DELETE FROM Friend WHERE UsrName='gina'"}
                 Exec(cn, sql)
             Next
             For Each id In {2, 5, 4}
@@ -40,10 +41,10 @@ Public Class CarveTests
 
         Dim rr As RecoveryResult = Carve(db, "alice")
 
-        Assert.Equal({"erin", "dave", "bob"}, Values(rr, "@table_name='Friend' and @user_name=''", "UsrName"))
-        Assert.Equal({"ERIN", "DAVE", "BOB"}, Values(rr, "@table_name='Friend'", "NickName"))
-        Assert.Equal({"2", "1", "1"}, Values(rr, "@table_name='Friend'", "Sex"))
-        Assert.Equal({"IMG_NO", "IMG_NO", "IMG_NO"}, Values(rr, "@table_name='Friend'", "Img"))
+        Assert.Equal({"hugo", "gina", "erin", "dave", "bob"}, Values(rr, "@table_name='Friend' and @user_name=''", "UsrName"))
+        Assert.Equal({"HUGO", "GINA", "ERIN", "DAVE", "BOB"}, Values(rr, "@table_name='Friend'", "NickName"))
+        Assert.Equal({"1", "1", "2", "1", "1"}, Values(rr, "@table_name='Friend'", "Sex"))
+        Assert.Equal({"IMG_NO", "IMG_NO", "IMG_NO", "IMG_NO", "IMG_NO"}, Values(rr, "@table_name='Friend'", "Img"))
         Assert.Equal({"message 5", "message 4", "message 2" & long2}, Values(rr, "@table_name='Chat_' and @user_name='alice'", "Message"))
         Assert.Equal({"1500000005", "1500000004", "1500000002"}, Values(rr, "@table_name='Chat_'", "CreateTime"))
         Assert.Equal({"1", "0", "0"}, Values(rr, "@table_name='Chat_'", "Des"))
@@ -73,5 +74,23 @@ Public Class CarveTests
         End Using
 
         Assert.Equal({"kept"}, Values(Carve(db, "bob"), "@table_name='Chat_'", "Message"))
+    End Sub
+
+    <Fact>
+    Public Sub FreelistPagesOfDeletedMessagesAreReadWhole()
+        Dim db As String = Path.Combine(NewDir(), "mm.sqlite")
+        Using cn = OpenDb(db)
+            AddFriend(cn, "alice", "Alice", lastChatTime:=1500000100)
+            For i As Integer = 1 To 100
+                AddMessage(cn, "alice", 1500000000 + i, "message " & i & " " & StrDup(90, "x"))
+            Next
+            Exec(cn, "DELETE FROM " & ChatTable("alice") & " WHERE MesLocalID BETWEEN 10 AND 90")
+        End Using
+
+        Using frm As New mainFrm
+            CallPrivate(frm, "Processfile", db)
+            Dim rr As RecoveryResult = GetPrivate(frm, "wcRecover")
+            Assert.Contains("message 50 " & StrDup(90, "x"), Values(rr, "@table_name='Chat_' and @user_name=''", "Message"))
+        End Using
     End Sub
 End Class
