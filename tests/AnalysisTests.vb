@@ -6,13 +6,7 @@ Public Class AnalysisTests
     Private Sub AddPage(ByVal rr As RecoveryResult, ByVal pg_nbr As Long, ParamArray timesAndMessages() As Object)
         rr.addNewPage(pg_nbr, "Chat_", "")
         For k As Integer = 0 To timesAndMessages.Length - 1 Step 2
-            Dim row As New clsRecord(15)
-            Dim values() As String = {"1", "0", "0", CStr(timesAndMessages(k)), timesAndMessages(k + 1), "4", "1", "1", "1"}
-            For i As Integer = 1 To 9
-                row.sHeader(i) = schemas.wc_message_header(i - 1)
-                row.sColumn(i) = values(i - 1)
-            Next
-            rr.addRecord(pg_nbr, row)
+            rr.addRecord(pg_nbr, Record(schemas.wc_message_header, "1", "0", "0", CStr(timesAndMessages(k)), timesAndMessages(k + 1), "4", "1", "1", "1"))
         Next
     End Sub
 

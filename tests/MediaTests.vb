@@ -49,14 +49,6 @@ Public Class MediaTests
         Return ids
     End Function
 
-    Private Shared Sub WaitUntil(ByVal condition As Func(Of Boolean), ByVal failure As String)
-        Dim started As Date = Now
-        While Not condition()
-            Assert.True(Now - started < TimeSpan.FromSeconds(10), failure)
-            Threading.Thread.Sleep(100)
-        End While
-    End Sub
-
     <Fact>
     Public Sub PlayMakesMp3FromAudAndGivesItToPlayer()
         Dim dir As String = NewDir()
@@ -70,7 +62,7 @@ Public Class MediaTests
 
         Dim mp3 As String = Environment.GetEnvironmentVariable("TEMP") & "\workingdir\" & md5 & "5.mp3"
         Assert.Equal(mp3, WMPLib.WindowsMediaPlayerClass.LastPlayed)
-        WaitUntil(Function() File.Exists(mp3) AndAlso ProcessesWith(md5 & "5.mp3").Count = 0, "ffmpeg made no .mp3")
+        WaitFor(Function() File.Exists(mp3) AndAlso ProcessesWith(md5 & "5.mp3").Count = 0, "ffmpeg made no .mp3")
         Assert.True(New FileInfo(mp3).Length > 0)
     End Sub
 
@@ -97,7 +89,7 @@ Public Class MediaTests
 
             answer = DialogResult.OK
             CallPrivate(NewPlayer(), "playrotate", dir & "/acct\Video\" & md5 & "\" & md5 & "7.mp4")
-            WaitUntil(Function() ProcessesWith("ffplay -autoexit -i " & video & " -vf rotate=270*(PI/180)  -window_title").Count > 0, "ffplay was not started with the video and the angle")
+            WaitFor(Function() ProcessesWith("ffplay -autoexit -i " & video & " -vf rotate=270*(PI/180)  -window_title").Count > 0, "ffplay was not started with the video and the angle")
         Finally
             timer.Dispose()
             For Each id As Integer In ProcessesWith(video)

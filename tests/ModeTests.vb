@@ -8,15 +8,6 @@ Public Class ModeTests
         Return account
     End Function
 
-    Public Shared Sub WaitFor(ByVal done As Func(Of Boolean))
-        Dim until As Date = Now.AddSeconds(10)
-        While Not done() AndAlso Now < until
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        End While
-        Assert.True(done())
-    End Sub
-
     <Fact>
     Public Sub OnlineModeCopiesThePhonesDocumentsAndListsItsAccountsMasked()
         Dim phone As String = NewDir()

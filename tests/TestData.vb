@@ -48,6 +48,26 @@ Public Module TestData
         Exec(cn, "INSERT INTO " & ChatTable(usrName) & " (MesSvrID, CreateTime, Message, Status, ImgStatus, Type, Des) VALUES (@p0, @p1, @p2, @p3, 1, @p4, @p5)", createTime, createTime, message, If(des = 0, 2, 4), type, des)
     End Sub
 
+    ''' <summary>A record as the carving lays it out: columns 1 on named by headers.</summary>
+    Public Function Record(ByVal headers() As String, ParamArray values() As String) As clsRecord
+        Dim rcd As New clsRecord(15)
+        For i As Integer = 0 To values.Length - 1
+            rcd.sHeader(i + 1) = headers(i)
+            rcd.sColumn(i + 1) = values(i)
+        Next
+        Return rcd
+    End Function
+
+    ''' <summary>Pumps the form's messages until done, failing after 10 seconds.</summary>
+    Public Sub WaitFor(ByVal done As Func(Of Boolean), Optional ByVal failure As String = "")
+        Dim until As Date = Now.AddSeconds(10)
+        While Not done() AndAlso Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Assert.True(done(), failure)
+    End Sub
+
     ''' <summary>Calls a member of obj, private or not.</summary>
     Public Function CallPrivate(ByVal obj As Object, ByVal name As String, ParamArray args() As Object) As Object
         Return obj.GetType().InvokeMember(name, BindingFlags.InvokeMethod Or BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, obj, args)

@@ -1,15 +1,5 @@
 Public Class ViewTests
     Private Shared ReadOnly FriendHeaders() As String = {"UsrName", "NickName", "Uin", "Email", "Mobile", "Sex", "FullPY", "ShortPY", "Img", "Type", "LastChatTime", "Draft"}
-    Private Shared ReadOnly ChatHeaders() As String = {"TableVer", "MesLocalID", "MesSvrID", "CreateTime", "Message", "Status", "ImgStatus", "Type", "Des"}
-
-    Private Shared Function Record(ByVal headers() As String, ParamArray values() As String) As clsRecord
-        Dim rcd As New clsRecord(15)
-        For i As Integer = 0 To values.Length - 1
-            rcd.sHeader(i + 1) = headers(i)
-            rcd.sColumn(i + 1) = values(i)
-        Next
-        Return rcd
-    End Function
 
     Private Shared Function Chained(ByVal pg_nbr As Long, ByVal chain_next As Integer) As wcPageAnalysis
         Return New wcPageAnalysis With {.pg_nbr = pg_nbr, .table_name = "Chat_", .chain_next = chain_next}
@@ -23,7 +13,7 @@ Public Class ViewTests
         frm.Panel2.Visible = True
         frm.existTab.SelectedTab = tree.Parent
         tree.SelectedNode = node
-        ModeTests.WaitFor(Function() BrowserText(frm, browser).Contains(shows))
+        WaitFor(Function() BrowserText(frm, browser).Contains(shows))
         Return BrowserText(frm, browser)
     End Function
 
@@ -82,11 +72,11 @@ Public Class ViewTests
         NewDir()
         Dim recovered As New RecoveryResult
         recovered.addNewPage(7, "Chat_", "")
-        recovered.addRecord(7, Record(ChatHeaders, "1", "1", "0", "1400000000", "Mine deleted", "2", "1", "1", "0"))
-        recovered.addRecord(7, Record(ChatHeaders, "1", "2", "0", "1400000060", "Theirs deleted", "4", "1", "1", "1"))
-        recovered.addRecord(7, Record(ChatHeaders, "1", "3", "0", "1400000300", "Later deleted", "4", "1", "1", "1"))
+        recovered.addRecord(7, Record(schemas.wc_message_header, "1", "1", "0", "1400000000", "Mine deleted", "2", "1", "1", "0"))
+        recovered.addRecord(7, Record(schemas.wc_message_header, "1", "2", "0", "1400000060", "Theirs deleted", "4", "1", "1", "1"))
+        recovered.addRecord(7, Record(schemas.wc_message_header, "1", "3", "0", "1400000300", "Later deleted", "4", "1", "1", "1"))
         recovered.addNewPage(9, "Chat_", "")
-        recovered.addRecord(9, Record(ChatHeaders, "1", "4", "0", "1400000900", "Next page", "2", "1", "1", "0"))
+        recovered.addRecord(9, Record(schemas.wc_message_header, "1", "4", "0", "1400000900", "Next page", "2", "1", "1", "0"))
         recovered.wcPgAnalysis = {Chained(7, 1), Chained(9, -1)}
         recovered.addUser("wxid_amy", "", 0, "", 4)
         Using frm As New mainFrm
