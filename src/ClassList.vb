@@ -68,7 +68,7 @@ Public Class fileByteProcessor
         Filename = fn
 
         ' file stream stores the unformatted binary data .
-        FileReader = File.Open(Filename, FileMode.Open)
+        FileReader = File.Open(Filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
 
         sqlite_file_hdr = readBytes(0, 256)
 
@@ -138,7 +138,7 @@ Public Class fileByteProcessor
     End Function
 
     Public Shared Sub showBytes_UTF8(ByVal fb() As Byte, ByVal Content_pos As Long, ByVal Content_len As Integer)
-        Dim to_display(Content_len) As Byte
+        Dim to_display(Content_len - 1) As Byte
         For i = 0 To Content_len - 1
             ' fb must hold Content_pos + Content_len bytes or indexing throws.
             to_display(i) = fb(Content_pos + i)
@@ -203,7 +203,7 @@ Public Class fileByteProcessor
         ' increments
         type_datalen_bytes = len_varint(fb, Startpos + header_offset_within_cell)
         header_offset_within_cell = header_offset_within_cell + type_datalen_bytes
-        header_length_within_cell = Eval_varint(fb, Startpos + header_offset_within_cell) - type_datalen_bytes
+        header_length_within_cell = Eval_varint(fb, Startpos + header_offset_within_cell) - len_varint(fb, Startpos + header_offset_within_cell)
     End Function
     Public Shared Function len_varint(ByVal fb() As Byte, ByVal Startpos As Long) As Long
         ' the byte is the last byte if the most significant digit is zero. Return the len of 1 otherwise call again
@@ -225,7 +225,7 @@ Public Class fileByteProcessor
             Return CLng(fb(Startpos))
         End If
         ' For a two-byte varint, 0x81 0x00 gives (1 * 128) + 0 = 128.
-        Return (fb(Startpos) - 128) * 128 + Eval_varint(fb, Startpos + 1)
+        Return ((CLng(fb(Startpos)) - 128) << (7 * len_varint(fb, Startpos + 1))) + Eval_varint(fb, Startpos + 1)
     End Function
     
 End Class

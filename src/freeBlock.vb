@@ -44,6 +44,7 @@ Public Class freeBlock
                 RoorPg = dtr1.GetDecimal(dtr1.GetOrdinal("rootpage"))
                 Exit While
             End While
+            dtr1.Close()
             cmd.Dispose()
             cn.Close()
             GC.Collect()

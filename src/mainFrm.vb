@@ -93,6 +93,7 @@ Public Class mainFrm
                     myprocess.StartInfo.UseShellExecute = False
                     myprocess.StartInfo.CreateNoWindow = True
                     myprocess.Start()
+                    myprocess.WaitForExit()
 
                     Return newamr.Replace(".amr", ".mp3")
                 Else
@@ -230,7 +231,7 @@ Public Class mainFrm
             array_friends = showExistedInfo(FilePath)
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Private Sub Predicate_time_consuming(ByVal fb() As Byte, ByVal Startpos As Long)
@@ -282,7 +283,7 @@ Public Class mainFrm
         If payloadSize <= U - 35 Then
             Return payloadSize
         Else
-            Dim M = ((U - 12) * 32 / 255) - 23
+            Dim M = ((U - 12) * 32 \ 255) - 23
             Dim K = M + ((payloadSize - M) Mod (U - 4))
             If K > U - 35 Then
                 Return M
@@ -379,13 +380,14 @@ Public Class mainFrm
         Next
 
         While overflow_external_absolute_pos <> 0                               '如果有溢出有效载荷处理
-            If ((overflow_external_absolute_pos - 1) * page_size) > UBound(fb1) Then Exit Function
+            If overflow_external_absolute_pos > mmFileReader.getPageCount() Then Exit Function
+            Dim fb_overflow() As Byte = mmFileReader.readPageBytes(overflow_external_absolute_pos)
             For k = 4 To page_size - 1
+                If j > UBound(concat_bytes_big_than_payload) Then GoTo out
+                concat_bytes_big_than_payload(j) = fb_overflow(k)
                 j = j + 1
-                If j >= UBound(concat_bytes_big_than_payload) Then GoTo out
-                concat_bytes_big_than_payload(j) = fb1((overflow_external_absolute_pos - 1) * page_size + k)
             Next
-            overflow_external_absolute_pos = fileByteProcessor.eval_byte_int(fb1, (overflow_external_absolute_pos - 1) * page_size, 4)
+            overflow_external_absolute_pos = fileByteProcessor.eval_byte_int(fb_overflow, 0, 4)
         End While
 
 out:
@@ -652,6 +654,9 @@ out:
             End Try
 
         End While
+        myReader.Close()
+        selCommand.Dispose()
+        mmDBCon.Close()
         Return tmpTreeNode
 
     End Function
@@ -673,6 +678,9 @@ out:
             While myReader.Read
                 nickname = myReader.GetString(myReader.GetOrdinal("NickName"))
             End While
+            myReader.Close()
+            selCommand.Dispose()
+            mmDBCon.Close()
             If nickname <> "" Then
                 Return nickname
             Else
@@ -704,6 +712,14 @@ out:
     End Sub
 
     Private Sub bwRecovery_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bwRecovery.RunWorkerCompleted
+        If e.Error IsNot Nothing Then
+            MsgBox("分析失败：" & e.Error.Message, MsgBoxStyle.Critical, app_title)
+            mmSel = ""
+            statusBar.Text = ""
+            btnBack.Enabled = True
+            btnExit.Enabled = True
+            Exit Sub
+        End If
         processProgressBar.Value = 100
         Processrecovery()
 
@@ -1759,9 +1775,9 @@ out:
         End If
 
         If iPhoneInterface.Exists(sourceOnPhone) Then
+            Dim phoneFile As iPhoneFile
+            Dim OutFile As FileStream
             Try
-                Dim phoneFile As iPhoneFile
-                Dim OutFile As FileStream
                 Dim nBytesRead As Integer
                 phoneFile = iPhoneFile.OpenRead(iPhoneInterface, sourceOnPhone)
                 OutFile = File.OpenWrite(destinationOnComputer)
@@ -1777,7 +1793,8 @@ out:
                 strReadBytes = True
             Catch ex As Exception
                 strReadBytes = False
-
+                If phoneFile IsNot Nothing Then phoneFile.Close()
+                If OutFile IsNot Nothing Then OutFile.Close()
             Finally
 
             End Try

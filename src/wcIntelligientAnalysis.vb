@@ -224,10 +224,15 @@ Public Class wcIntelligientAnalysis
                                 get_contact.Parameters.AddWithValue("@speaker", speaker)
                                 If get_contact.ExecuteScalar > 0 Then
                                     wcRecover.wcPgAnalysis(ai).contact = chatrooms.GetString(chatrooms.GetOrdinal("UsrName"))
+                                    get_contact.Dispose()
+                                    chatrooms.Close()
+                                    tb_chatroom.Dispose()
+                                    db.Close()
                                     GoTo NextPage
                                 End If
                                 get_contact.Dispose()
                             End While
+                            chatrooms.Close()
                             tb_chatroom.Dispose()
                             db.Close()
                             db.Dispose()
@@ -265,8 +270,8 @@ Public Class wcIntelligientAnalysis
 
                         For Each match As System.Text.RegularExpressions.Match In matches
                             ' Sender names may be wrapped in CDATA. The inner text is used when
-                            ' the element contains CDATA.
-                            Dim reg2 As New System.Text.RegularExpressions.Regex(".*<!\[CDATA\[(.+)\]\]>.*")
+                            ' the element contains CDATA, and the plain name otherwise.
+                            Dim reg2 As New System.Text.RegularExpressions.Regex(".*<!\[CDATA\[(.+)\]\]>.*|.+")
                             Dim fullMatch As String = match.Groups(1).Value
                             Dim matches2 As System.Text.RegularExpressions.MatchCollection = reg2.Matches(fullMatch)
                             For Each match2 As System.Text.RegularExpressions.Match In matches2
@@ -339,11 +344,14 @@ NextPage:
             Dim users As System.Data.SQLite.SQLiteDataReader = tb_friend.ExecuteReader
             While users.Read
                 userName = users.GetString(users.GetOrdinal("UsrName"))
+                users.Close()
                 ' Exit Try skips the reset to "", so a found name survives to the Return.
                 Exit Try
             End While
+            users.Close()
             userName = ""
         Catch ex As Exception
+        Finally
             tb_friend.Dispose()
             db.Close()
             db.Dispose()
@@ -372,8 +380,10 @@ NextPage:
             tb_username.Connection = db
             Dim msgs As System.Data.SQLite.SQLiteDataReader = tb_username.ExecuteReader
             While msgs.Read
-                Return isCommercial(msgs.GetString(msgs.GetOrdinal("Message")))
+                isTableCommercial = isCommercial(msgs.GetString(msgs.GetOrdinal("Message")))
+                Exit While
             End While
+            msgs.Close()
             tb_username.Dispose()
             db.Close()
             db.Dispose()
@@ -479,12 +489,16 @@ NextPage:
                 lex_users(users_cntr).LastChatTime = Convert.ToInt64(users.GetDecimal(users.GetOrdinal("LastChatTime")))
                 tb_chat.Connection = db
                 tb_chat.CommandText = "select min(CreateTime) as min_time, max(CreateTime) as max_time from Chat_" & GetMd5Hash(users.GetString(users.GetOrdinal("UsrName")))
-                Dim chats As System.Data.SQLite.SQLiteDataReader = tb_chat.ExecuteReader
-                While chats.Read
-                    lex_users(users_cntr).MinChatTime = Convert.ToInt64(chats.GetDecimal(chats.GetOrdinal("min_time")))
-                    lex_users(users_cntr).MaxChatTime = Convert.ToInt64(chats.GetDecimal(chats.GetOrdinal("max_time")))
-                End While
-                chats.Close()
+                ' An empty table gives NULL times and a missing one fails: either has no messages.
+                Try
+                    Dim chats As System.Data.SQLite.SQLiteDataReader = tb_chat.ExecuteReader
+                    While chats.Read AndAlso Not chats.IsDBNull(chats.GetOrdinal("min_time"))
+                        lex_users(users_cntr).MinChatTime = Convert.ToInt64(chats.GetDecimal(chats.GetOrdinal("min_time")))
+                        lex_users(users_cntr).MaxChatTime = Convert.ToInt64(chats.GetDecimal(chats.GetOrdinal("max_time")))
+                    End While
+                    chats.Close()
+                Catch ex As System.Data.SQLite.SQLiteException
+                End Try
                 users_cntr = users_cntr + 1
             End While
             For i As Integer = 0 To UBound(wcRecover.wcPgAnalysis)
@@ -496,15 +510,18 @@ NextPage:
                             If Not reg2.IsMatch(lex_users(j).UsrName) Then
                                 If lex_users(j).LastChatTime < wcRecover.wcPgAnalysis(i).max_time Then
                                     wcRecover.wcPgAnalysis(i).exclusive_contacts = wcRecover.wcPgAnalysis(i).exclusive_contacts & lex_users(j).UsrName & ";"
-                                    ' Replace needs the trailing ";" to remove a whole entry from
-                                    ' the list.
-                                    wcRecover.wcPgAnalysis(i).possible_contacts = wcRecover.wcPgAnalysis(i).possible_contacts.Replace(lex_users(j).UsrName & ";", "")
+                                    ' Replace needs the ";" on both sides to remove a whole entry
+                                    ' from the list.
+                                    wcRecover.wcPgAnalysis(i).possible_contacts = (";" & wcRecover.wcPgAnalysis(i).possible_contacts).Replace(";" & lex_users(j).UsrName & ";", ";").Substring(1)
                                 Else
                                     tb_chat.CommandText = "select count(*) from Chat_" & GetMd5Hash(lex_users(j).UsrName) & " where CreateTime between " & wcRecover.wcPgAnalysis(i).min_time & " and " & wcRecover.wcPgAnalysis(i).max_time
-                                    If tb_chat.ExecuteScalar() > 0 Then
-                                        wcRecover.wcPgAnalysis(i).exclusive_contacts = wcRecover.wcPgAnalysis(i).exclusive_contacts & lex_users(j).UsrName & ";"
-                                        wcRecover.wcPgAnalysis(i).possible_contacts = wcRecover.wcPgAnalysis(i).possible_contacts.Replace(lex_users(j).UsrName & ";", "")
-                                    End If
+                                    Try
+                                        If tb_chat.ExecuteScalar() > 0 Then
+                                            wcRecover.wcPgAnalysis(i).exclusive_contacts = wcRecover.wcPgAnalysis(i).exclusive_contacts & lex_users(j).UsrName & ";"
+                                            wcRecover.wcPgAnalysis(i).possible_contacts = (";" & wcRecover.wcPgAnalysis(i).possible_contacts).Replace(";" & lex_users(j).UsrName & ";", ";").Substring(1)
+                                        End If
+                                    Catch ex As System.Data.SQLite.SQLiteException
+                                    End Try
                                 End If
                             End If
                         Next
@@ -515,13 +532,16 @@ NextPage:
                             If reg2.IsMatch(lex_users(j).UsrName) Then
                                 If lex_users(j).LastChatTime < wcRecover.wcPgAnalysis(i).max_time Then
                                     wcRecover.wcPgAnalysis(i).exclusive_contacts = wcRecover.wcPgAnalysis(i).exclusive_contacts & lex_users(j).UsrName & ";"
-                                    wcRecover.wcPgAnalysis(i).possible_contacts = wcRecover.wcPgAnalysis(i).possible_contacts.Replace(lex_users(j).UsrName & ";", "")
+                                    wcRecover.wcPgAnalysis(i).possible_contacts = (";" & wcRecover.wcPgAnalysis(i).possible_contacts).Replace(";" & lex_users(j).UsrName & ";", ";").Substring(1)
                                 Else
                                     tb_chat.CommandText = "select count(*) from Chat_" & GetMd5Hash(lex_users(j).UsrName) & " where CreateTime between " & wcRecover.wcPgAnalysis(i).min_time & " and " & wcRecover.wcPgAnalysis(i).max_time
-                                    If tb_chat.ExecuteScalar() > 0 Then
-                                        wcRecover.wcPgAnalysis(i).exclusive_contacts = wcRecover.wcPgAnalysis(i).exclusive_contacts & lex_users(j).UsrName & ";"
-                                        wcRecover.wcPgAnalysis(i).possible_contacts = wcRecover.wcPgAnalysis(i).possible_contacts.Replace(lex_users(j).UsrName & ";", "")
-                                    End If
+                                    Try
+                                        If tb_chat.ExecuteScalar() > 0 Then
+                                            wcRecover.wcPgAnalysis(i).exclusive_contacts = wcRecover.wcPgAnalysis(i).exclusive_contacts & lex_users(j).UsrName & ";"
+                                            wcRecover.wcPgAnalysis(i).possible_contacts = (";" & wcRecover.wcPgAnalysis(i).possible_contacts).Replace(";" & lex_users(j).UsrName & ";", ";").Substring(1)
+                                        End If
+                                    Catch ex As System.Data.SQLite.SQLiteException
+                                    End Try
                                 End If
                             End If
                         Next
@@ -619,11 +639,12 @@ NextPage:
                             End If
                         Next
                         wcRecover.wcPgAnalysis(front_rcrd).chain_next = -1                     'No Chain Next
-                        If (possible_contacts <> "") Then
+                        If (possible_contacts <> "") Or (nick_name_contact <> "") Then
                             ' A single "name;" entry has no ";" before its terminator, so the
-                            ' chain is registered under that name. More candidates get a numbered
-                            ' placeholder name, with the candidates passed along.
-                            If Not possible_contacts.Substring(0, possible_contacts.Length - 1).Contains(";") Then
+                            ' chain is registered under that name. More candidates, or a nickname
+                            ' alone, get a numbered placeholder name, with the candidates passed
+                            ' along.
+                            If possible_contacts <> "" AndAlso Not possible_contacts.Substring(0, possible_contacts.Length - 1).Contains(";") Then
                                 wcRecover.addUser(possible_contacts.Substring(0, possible_contacts.Length - 1), "", iCnt, "", rcd_Cnt)
                             Else
                                 If nick_name_contact = "" Then
@@ -670,7 +691,7 @@ NextPage:
         If contacts1 = "" Or contacts2 = "" Then Return ""
         Dim contacts1_colla() As String = contacts1.Substring(0, contacts1.Length - 1).Split(";"c)
         For i As Integer = 0 To UBound(contacts1_colla)
-            If contacts2.Contains(contacts1_colla(i)) Then shared_contacts = shared_contacts & contacts1_colla(i) & ";"
+            If (";" & contacts2 & ";").Contains(";" & contacts1_colla(i) & ";") Then shared_contacts = shared_contacts & contacts1_colla(i) & ";"
         Next
         Return shared_contacts
     End Function

@@ -1,3 +1,5 @@
+Imports System.Diagnostics
+
 ''' <summary>The analysis of recovered message pages: kind, contact, candidates and chains.</summary>
 Public Class AnalysisTests
     Private Const T As Long = 1500000000
@@ -53,7 +55,44 @@ Public Class AnalysisTests
         Call New wcIntelligientAnalysis(rr, db).Analysis()
         ' Pages 3 and 4 are alice's alone and 80 seconds apart; each group page finds its chatroom by its speaker.
         Using frm As New mainFrm
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
+            Dim before As Integer = OpenHandles(db)
             Assert.Equal("Alice@0(4) Family@2(2) Work@3(1)", Users(rr, Function(u) CStr(CallPrivate(frm, "getNickName", u, db))))
+            Assert.Equal(before, OpenHandles(db))
+        End Using
+    End Sub
+
+    ''' <summary>How many of this process's file descriptors are open on file.</summary>
+    Private Function OpenHandles(ByVal file As String) As Integer
+        Using find As Process = Process.Start(New ProcessStartInfo("find", "/proc/" & Process.GetCurrentProcess().Id & "/fd -lname " & file) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Return find.StandardOutput.ReadToEnd().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Length
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ADamagedDatabaseIsReportedAndTheWindowStaysUsable()
+        Dim documents As String = Path.Combine(NewDir(), "Documents")
+        File.WriteAllText(Path.Combine(ModeTests.MakeAccount(documents, "wxid_bad"), "DB", "mm.sqlite"), StrDup(4096, "x"))
+        Dim shown As New List(Of String)
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) Not TypeOf f Is mainFrm).ToList()
+                                       shown.Add(dialog.GetType().Name)
+                                       dialog.Close()
+                                   Next
+                               End Sub
+        Using frm As New mainFrm
+            ShowFirstAccount(frm, documents)
+            timer.Start()
+            Try
+                frm.btnAnalysis.PerformClick()
+                WaitFor(Function() frm.btnBack.Enabled AndAlso shown.Count > 0, "the analysis did not end usably with a message")
+                Assert.Equal({"MessageBoxForm"}, shown)
+                Assert.Equal(0, frm.tvFriends.Nodes.Count)
+            Finally
+                timer.Dispose()
+            End Try
         End Using
     End Sub
 
@@ -110,9 +149,16 @@ Public Class AnalysisTests
         Dim rr As New RecoveryResult
         AddPage(rr, 3, T, "hi", T + 20, "how are you")
         AddPage(rr, 4, T + 7000, "nobody:" & vbLf & "hi", T + 7005, "nobody:" & vbLf & "bye")
-        Call New wcIntelligientAnalysis(rr, MakeAccount()).Analysis()
+        Dim db As String = MakeAccount()
+        ' dan's table is empty and eve has none: neither has messages in any time range.
+        Using cn = OpenDb(db)
+            AddFriend(cn, "dan", "Dan", lastChatTime:=T + 9000)
+            AddFriend(cn, "eve", "Eve", lastChatTime:=T + 9000)
+            Exec(cn, "CREATE TABLE " & ChatTable("dan") & " (" & ChatColumns & ")")
+        End Using
+        Call New wcIntelligientAnalysis(rr, db).Analysis()
         Assert.Equal("bob;carl;", Analysed(rr, 3).exclusive_contacts)
-        Assert.Equal("alice;", Analysed(rr, 3).possible_contacts)
+        Assert.Equal("alice;dan;eve;", Analysed(rr, 3).possible_contacts)
         Assert.Equal("111@chatroom;333@chatroom;", Analysed(rr, 4).exclusive_contacts)
         Assert.Equal("222@chatroom;", Analysed(rr, 4).possible_contacts)
     End Sub
@@ -128,8 +174,11 @@ Public Class AnalysisTests
                                            Return New wcPageAnalysis With {.pg_nbr = i, .table_name = "Chat_", .record_count = i + 1, .min_time = T + CLng(v(0)), .max_time = T + CLng(v(1)),
                                                .contact = v(2), .possible_contacts = v(3), .no_time_success_guess = v(2) <> ""}
                                        End Function).ToArray()
+        ' The last page's contact is a nickname that no friend has.
+        rr.wcPgAnalysis = rr.wcPgAnalysis.Concat({New wcPageAnalysis With {.pg_nbr = 7, .table_name = "Chat_", .record_count = 2, .min_time = T + 95000, .max_time = T + 95010, .contact = "未已知", .nick_name_contact = "Stranger"}}).ToArray()
         analyser.contactAnalysis4()
-        Assert.Equal("bob@0(3) bob@2(3) 未知联系人 1@3(4) erin@4(5) <pushmail>@5(13)", Users(rr, Function(u) u))
-        Assert.Equal({1, -1, -1, -1, -1, 6, -1}, rr.wcPgAnalysis.Select(Function(a) a.chain_next))
+        Assert.Equal("bob@0(3) bob@2(3) 未知联系人 1@3(4) erin@4(5) <pushmail>@5(13) 未已知 1@7(2)", Users(rr, Function(u) u))
+        Assert.Equal("Stranger", rr.xmlWCValidUsers.SelectSingleNode("/users/user[.='未已知 1']/@nick_name").Value)
+        Assert.Equal({1, -1, -1, -1, -1, 6, -1, -1}, rr.wcPgAnalysis.Select(Function(a) a.chain_next))
     End Sub
 End Class

@@ -4,11 +4,14 @@ Public Class CarveTests
         Dim copy As String = db.Replace(".sqlite", "_copy.sqlite")
         File.Copy(db, copy, True)
         Dim rr As New RecoveryResult
-        Dim reader As New fileByteProcessor(copy)
-        Dim processor As New freeBlock(copy, rr, reader, 0)
-        processor.readFreeblocks("Friend", "")
-        processor.readFreeblocks(ChatTable(usrName), usrName)
-        reader.close()
+        ' Another program may hold the file open for reading and writing.
+        Using holder As New FileStream(copy, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
+            Dim reader As New fileByteProcessor(copy)
+            Dim processor As New freeBlock(copy, rr, reader, 0)
+            processor.readFreeblocks("Friend", "")
+            processor.readFreeblocks(ChatTable(usrName), usrName)
+            reader.close()
+        End Using
         Return rr
     End Function
 
@@ -79,10 +82,12 @@ Public Class CarveTests
     <Fact>
     Public Sub FreelistPagesOfDeletedMessagesAreReadWhole()
         Dim db As String = Path.Combine(NewDir(), "mm.sqlite")
+        ' Message 50 spills onto two overflow pages, and its text's serial type takes a 3-byte varint.
+        Dim long50 As String = "message 50 " & StrDup(8400, "y")
         Using cn = OpenDb(db)
             AddFriend(cn, "alice", "Alice", lastChatTime:=1500000100)
             For i As Integer = 1 To 100
-                AddMessage(cn, "alice", 1500000000 + i, "message " & i & " " & StrDup(90, "x"))
+                AddMessage(cn, "alice", 1500000000 + i, If(i = 50, long50, "message " & i & " " & StrDup(90, "x")))
             Next
             Exec(cn, "DELETE FROM " & ChatTable("alice") & " WHERE MesLocalID BETWEEN 10 AND 90")
         End Using
@@ -90,7 +95,8 @@ Public Class CarveTests
         Using frm As New mainFrm
             CallPrivate(frm, "Processfile", db)
             Dim rr As RecoveryResult = GetPrivate(frm, "wcRecover")
-            Assert.Contains("message 50 " & StrDup(90, "x"), Values(rr, "@table_name='Chat_' and @user_name=''", "Message"))
+            Assert.Contains("message 60 " & StrDup(90, "x"), Values(rr, "@table_name='Chat_' and @user_name=''", "Message"))
+            Assert.Contains(long50, Values(rr, "@table_name='Chat_' and @user_name=''", "Message"))
         End Using
     End Sub
 End Class

@@ -62,7 +62,8 @@ Public Class MediaTests
 
         Dim mp3 As String = Environment.GetEnvironmentVariable("TEMP") & "\workingdir\" & md5 & "5.mp3"
         Assert.Equal(mp3, WMPLib.WindowsMediaPlayerClass.LastPlayed)
-        WaitFor(Function() File.Exists(mp3) AndAlso ProcessesWith(md5 & "5.mp3").Count = 0, "ffmpeg made no .mp3")
+        ' The player is given the .mp3 only once ffmpeg has finished it.
+        Assert.Empty(ProcessesWith(md5 & "5.mp3"))
         Assert.True(New FileInfo(mp3).Length > 0)
     End Sub
 

@@ -58,6 +58,15 @@ Public Module TestData
         Return rcd
     End Function
 
+    ''' <summary>Shows the form in manual mode on documents, as 浏览... leaves it, with its first account selected.</summary>
+    Public Sub ShowFirstAccount(ByVal frm As mainFrm, ByVal documents As String)
+        frm.Show()
+        frm.btnManualMode.PerformClick()
+        frm.txtFolder.Text = documents
+        frm.lstWCAccount.Items.AddRange(CallPrivate(frm, "show_wc_accounts", documents))
+        frm.lstWCAccount.Items(0).Selected = True
+    End Sub
+
     ''' <summary>Pumps the form's messages until done, failing after 10 seconds.</summary>
     Public Sub WaitFor(ByVal done As Func(Of Boolean), Optional ByVal failure As String = "")
         Dim until As Date = Now.AddSeconds(10)

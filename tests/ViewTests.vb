@@ -30,11 +30,7 @@ Public Class ViewTests
             AddMessage(cn, "9@chatroom", 1400000000, "wxid_amy:hello club")
         End Using
         Using frm As New mainFrm
-            frm.Show()
-            frm.btnManualMode.PerformClick()
-            frm.txtFolder.Text = documents
-            frm.lstWCAccount.Items.AddRange(CallPrivate(frm, "show_wc_accounts", documents))
-            frm.lstWCAccount.Items(0).Selected = True
+            ShowFirstAccount(frm, documents)
             ' What the analysis leaves for this view: the copy's name and the friends' nodes.
             SetPrivate(frm, "mmFilePath", db.Replace(".sqlite", "_copy.sqlite"))
             frm.tvFriends.Nodes.AddRange(CallPrivate(frm, "showExistedInfo", db))
