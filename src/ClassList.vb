@@ -15,7 +15,7 @@ Public Class clsPageInfo
     Public number_of_cells As Integer '      UInt16 The two-byte integer at offset 3 gives the number of cells on the page.
     Public cell_area_pos As Integer '            UInt16 The two-byte integer at offset 5 designates the start of the cell content area.
     '           A zero value for this integer is interpreted as 65536.
-    Public fragemented_bytes As Integer ' Un Page Size-1  The one-byte integer at offset 7 gives the number of fragmented free bytes within the cell content area.
+    Public fragmented_bytes As Integer ' Un Page Size-1  The one-byte integer at offset 7 gives the number of fragmented free bytes within the cell content area.
     Public right_most_pointer As Long '       UInt32  right-most pointer. This value appears in the header of interior b-tree pages only and is omitted from all other pages
 End Class
 
@@ -129,12 +129,12 @@ Public Class fileByteProcessor
         Return fb
     End Function
     Public Function readPageBytes(ByVal pg_nbr As Integer) As Byte()
-        Dim fb_page_header(pg_sz - 1) As Byte
+        Dim fb_page(pg_sz - 1) As Byte
         ' Page numbers start at 1, so page n begins at (n - 1) * pg_sz; page 3 with a 4096-byte
         ' page size starts at byte 8192.
         FileReader.Seek((pg_nbr - 1) * pg_sz, System.IO.SeekOrigin.Begin)
-        FileReader.Read(fb_page_header, 0, pg_sz)
-        Return fb_page_header
+        FileReader.Read(fb_page, 0, pg_sz)
+        Return fb_page
     End Function
 
     Public Shared Sub showBytes_UTF8(ByVal fb() As Byte, ByVal Content_pos As Long, ByVal Content_len As Integer)
@@ -173,7 +173,7 @@ Public Class fileByteProcessor
         ' A zero value for this integer is interpreted as 65536.
         getPgInfo.cell_area_pos = eval_byte_int(fb, Startpos + 5, 2)
         'A 1-byte integer giving the number of fragmented free bytes within the cell content area.
-        getPgInfo.fragemented_bytes = CInt(fb(Startpos + 7))
+        getPgInfo.fragmented_bytes = CInt(fb(Startpos + 7))
         ' The four byte page number. This value is only present in interior btree pages
         getPgInfo.right_most_pointer = eval_byte_int(fb, Startpos + 8, 4)
     End Function

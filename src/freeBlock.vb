@@ -31,7 +31,7 @@ Public Class freeBlock
     Public Function getRootPgNbr(ByVal table_name As String) As Integer
         Dim cmd As SQLiteCommand = New SQLiteCommand()
         Dim cn As SQLiteConnection
-        Dim RoorPg As Integer
+        Dim RootPg As Integer
         Try
             cn = New SQLiteConnection("Data Source=" & dbPath)
             cmd.CommandText = "select rootpage from sqlite_master where type='table' and tbl_name=@tbl_name"
@@ -41,14 +41,14 @@ Public Class freeBlock
             Dim dtr1 As SQLiteDataReader = cmd.ExecuteReader()
             While (dtr1.Read())
                 ' Only the first matching row is used. No row, or any error, gives 0.
-                RoorPg = dtr1.GetDecimal(dtr1.GetOrdinal("rootpage"))
+                RootPg = dtr1.GetDecimal(dtr1.GetOrdinal("rootpage"))
                 Exit While
             End While
             dtr1.Close()
             cmd.Dispose()
             cn.Close()
             GC.Collect()
-            Return RoorPg
+            Return RootPg
         Catch ex As Exception
             cmd.Dispose()
             cn.Close()
@@ -81,23 +81,23 @@ Public Class freeBlock
     End Function
     Public Function readFreeblocks_Interior(ByVal pg_nbr As Integer)
         Dim StartPos As Long = 0
-        Dim leftmost_pg_nbr, freeblock_count, page_content_start As Integer
+        Dim rightmost_pg_nbr, cell_count, page_content_start As Integer
         Dim bTarget() As Byte = mmFR.readPageBytes(pg_nbr)
         ' Byte 8 of an interior header holds a 4-byte page number, and bytes 3-4 the cell count.
         ' The cell pointers start at byte 12, and each cell begins with a 4-byte child page
         ' number.
-        leftmost_pg_nbr = fileByteProcessor.eval_byte_int(bTarget, StartPos + 8, 4)
-        freeblock_count = fileByteProcessor.eval_byte_int(bTarget, StartPos + 3, 2)
+        rightmost_pg_nbr = fileByteProcessor.eval_byte_int(bTarget, StartPos + 8, 4)
+        cell_count = fileByteProcessor.eval_byte_int(bTarget, StartPos + 3, 2)
         page_content_start = fileByteProcessor.eval_byte_int(bTarget, StartPos + 5, 2)
-        Dim fb_head_Pos, fb_pg_nbr As Integer
-        For j As Integer = 0 To freeblock_count - 1
-            fb_head_Pos = fileByteProcessor.eval_byte_int(bTarget, StartPos + 12 + j * 2, 2)
-            fb_pg_nbr = fileByteProcessor.eval_byte_int(bTarget, StartPos + fb_head_Pos, 4)
+        Dim cell_Pos, child_pg_nbr As Integer
+        For j As Integer = 0 To cell_count - 1
+            cell_Pos = fileByteProcessor.eval_byte_int(bTarget, StartPos + 12 + j * 2, 2)
+            child_pg_nbr = fileByteProcessor.eval_byte_int(bTarget, StartPos + cell_Pos, 4)
             ' Only one level is followed. A child that is itself interior yields nothing, because
             ' only type 13 pages are scanned.
-            readFreeblocks_Leaf(fb_pg_nbr)
+            readFreeblocks_Leaf(child_pg_nbr)
         Next
-        readFreeblocks_Leaf(leftmost_pg_nbr)
+        readFreeblocks_Leaf(rightmost_pg_nbr)
         processed_pgs = processed_pgs + 1
         ' Progress fires only when processed_pgs * 100 is a multiple of pg_count. For example,
         ' with 400 pages it fires every 4 pages.
@@ -115,12 +115,12 @@ Public Class freeBlock
     Private Sub Process_freeblocks_withinapage(ByVal pg_nbr As Integer)
         Dim eachPage() As Byte = mmFR.readPageBytes(pg_nbr)
         Dim page_Type_Code As Integer = eachPage(0)
-        Dim freeblock_Offest As Integer
+        Dim freeblock_Offset As Integer
         If page_Type_Code = 13 Then
             ' Bytes 1-2 of a leaf page header hold the big-endian offset of the first freeblock. A
             ' value of 0 means the page has none.
-            freeblock_Offest = eachPage(1) * 256 + eachPage(2)
-            If freeblock_Offest > 0 Then Process_freeblock(pg_nbr, freeblock_Offest)
+            freeblock_Offset = eachPage(1) * 256 + eachPage(2)
+            If freeblock_Offset > 0 Then Process_freeblock(pg_nbr, freeblock_Offset)
         End If
         GC.Collect()
     End Sub

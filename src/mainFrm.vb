@@ -234,15 +234,15 @@ Public Class mainFrm
             Throw
         End Try
     End Sub
-    Private Sub Predicate_time_consuming(ByVal fb() As Byte, ByVal Startpos As Long)
+    Private Sub Predict_time_consuming(ByVal fb() As Byte, ByVal Startpos As Long)
         Dim cell_count As Integer = fb(Startpos + 4) * 256 * 256 * 256 + fb(Startpos + 5) * 256 * 256 + fb(Startpos + 6) * 256 + fb(Startpos + 7)
         For i As Integer = 0 To cell_count - 1
             ProgressMax += 1
         Next
 
-        Dim Rightmostpage As Long = fb(Startpos) * 256 * 256 * 256 + fb(Startpos + 1) * 256 * 256 + fb(Startpos + 2) * 256 + fb(Startpos + 3)
-        If Rightmostpage > 0 Then
-            Predicate_time_consuming(fb, page_size * (Rightmostpage - 1))
+        Dim Nexttrunkpage As Long = fb(Startpos) * 256 * 256 * 256 + fb(Startpos + 1) * 256 * 256 + fb(Startpos + 2) * 256 + fb(Startpos + 3)
+        If Nexttrunkpage > 0 Then
+            Predict_time_consuming(fb, page_size * (Nexttrunkpage - 1))
         End If
 
     End Sub
@@ -256,15 +256,15 @@ Public Class mainFrm
 
             ProgressIndicator += 1
 
-            Dim celllocation As Long = fb(Startpos + 8 + i * 4) * 256 * 256 * 256 + fb(Startpos + 9 + i * 4) * 256 * 256 + fb(Startpos + 10 + i * 4) * 256 + fb(Startpos + 11 + i * 4)
-            Process_leaf_page(celllocation)
+            Dim leaf_pg_nbr As Long = fb(Startpos + 8 + i * 4) * 256 * 256 * 256 + fb(Startpos + 9 + i * 4) * 256 * 256 + fb(Startpos + 10 + i * 4) * 256 + fb(Startpos + 11 + i * 4)
+            Process_leaf_page(leaf_pg_nbr)
 
         Next
 
-        Dim Rightmostpage As Long = fb(Startpos) * 256 * 256 * 256 + fb(Startpos + 1) * 256 * 256 + fb(Startpos + 2) * 256 + fb(Startpos + 3)
+        Dim Nexttrunkpage As Long = fb(Startpos) * 256 * 256 * 256 + fb(Startpos + 1) * 256 * 256 + fb(Startpos + 2) * 256 + fb(Startpos + 3)
 
-        If Rightmostpage > 0 Then
-            Processtrunkpage(page_size * (Rightmostpage - 1))
+        If Nexttrunkpage > 0 Then
+            Processtrunkpage(page_size * (Nexttrunkpage - 1))
         End If
 
         Processed_Pgs += 1
@@ -363,7 +363,7 @@ Public Class mainFrm
         Dim l As Integer
         Dim Startposstream As Long
         Dim ColumnCount As Int16
-        Dim overflow_external_absolute_pos As Long = Overflow
+        Dim overflow_pg_nbr As Long = Overflow
         Dim lB As Integer
         Dim lheaderlen As Integer
         Dim Checkjump As Long
@@ -379,15 +379,15 @@ Public Class mainFrm
             concat_bytes_big_than_payload(j) = fb1(Startpos1 + j)
         Next
 
-        While overflow_external_absolute_pos <> 0                               '如果有溢出有效载荷处理
-            If overflow_external_absolute_pos > mmFileReader.getPageCount() Then Exit Function
-            Dim fb_overflow() As Byte = mmFileReader.readPageBytes(overflow_external_absolute_pos)
+        While overflow_pg_nbr <> 0                               '如果有溢出有效载荷处理
+            If overflow_pg_nbr > mmFileReader.getPageCount() Then Exit Function
+            Dim fb_overflow() As Byte = mmFileReader.readPageBytes(overflow_pg_nbr)
             For k = 4 To page_size - 1
                 If j > UBound(concat_bytes_big_than_payload) Then GoTo out
                 concat_bytes_big_than_payload(j) = fb_overflow(k)
                 j = j + 1
             Next
-            overflow_external_absolute_pos = fileByteProcessor.eval_byte_int(fb_overflow, 0, 4)
+            overflow_pg_nbr = fileByteProcessor.eval_byte_int(fb_overflow, 0, 4)
         End While
 
 out:
@@ -552,7 +552,7 @@ out:
     End Function
 
 #Region "Utilities like eval_int/len_int"
-    Private Function eval_big_endian(ByVal fb() As Byte, ByVal Startpos As Long, ByVal len_int As Integer) As Long
+    Private Function eval_little_endian(ByVal fb() As Byte, ByVal Startpos As Long, ByVal len_int As Integer) As Long
         Dim i As Integer = 0
         Dim ByteLen As Long = 0
         For i = len_int - 1 To 0 Step -1
