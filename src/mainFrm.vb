@@ -54,25 +54,25 @@ Public Class mainFrm
             player.controls.play()
         End Sub
 
-        Public Sub playvideo(ByVal amrpath As String)
-            amrpath = amrpath.Replace(Chr(34), "")
+        Public Sub playvideo(ByVal videoPath As String)
+            videoPath = videoPath.Replace(Chr(34), "")
             Dim myprocess As New Process
             myprocess.StartInfo.FileName = Application.StartupPath & "\ffplay.exe"
-            myprocess.StartInfo.Arguments = "-autoexit -i " & Chr(34) & amrpath & Chr(34) & " -window_title " & Chr(34) & "播放视频" & Chr(34)
+            myprocess.StartInfo.Arguments = "-autoexit -i " & Chr(34) & videoPath & Chr(34) & " -window_title " & Chr(34) & "播放视频" & Chr(34)
             myprocess.StartInfo.UseShellExecute = False
             myprocess.StartInfo.CreateNoWindow = True
             myprocess.Start()
         End Sub
 
 
-        Public Sub playrotate(ByVal amrpath As String)
+        Public Sub playrotate(ByVal videoPath As String)
             Dim Dialog As New rotatefrm
             If Dialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                amrpath = amrpath.Replace(Chr(34), "")
+                videoPath = videoPath.Replace(Chr(34), "")
                 Dim myprocess As New Process
                 myprocess.StartInfo.FileName = Application.StartupPath & "\ffplay.exe"
 
-                myprocess.StartInfo.Arguments = "-autoexit -i " & Chr(34) & amrpath & Chr(34) & " -vf " & Chr(34) & "rotate=" & Dialog.degree & "*(PI/180) " & Chr(34) & " -window_title " & Chr(34) & "播放视频" & Chr(34)
+                myprocess.StartInfo.Arguments = "-autoexit -i " & Chr(34) & videoPath & Chr(34) & " -vf " & Chr(34) & "rotate=" & Dialog.degree & "*(PI/180) " & Chr(34) & " -window_title " & Chr(34) & "播放视频" & Chr(34)
                 myprocess.StartInfo.UseShellExecute = False
                 myprocess.StartInfo.CreateNoWindow = True
                 myprocess.Start()
@@ -903,7 +903,7 @@ out:
     End Function
 
     Private mmSel As String = ""
-    Private Sub btnAnalysis_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAnalysis.Click
+    Private Sub btnAnalysis_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAnalysis.Click
         If mmSel <> txtFolder.Text & "\" & lstWCAccount.SelectedItems(0).SubItems(2).Text & "\DB\mm.sqlite" Then
             mmSel = txtFolder.Text & "\" & lstWCAccount.SelectedItems(0).SubItems(2).Text & "\DB\mm.sqlite"
         Else
@@ -1014,15 +1014,15 @@ out:
         selCommand.Connection = mmDBCon
 
         selCommand.CommandText = "SELECT count(*) FROM sqlite_master WHERE type='table' AND name='Chat_" & fileByteProcessor.GetMd5Hash(yourFriend) & "'"
-        Dim ChatTable As Long
+        Dim chatCount As Long
 
         If selCommand.ExecuteScalar > 0 Then
 
             selCommand.CommandText = "select count(*) from Chat_" & fileByteProcessor.GetMd5Hash(yourFriend)
-            ChatTable = selCommand.ExecuteScalar
+            chatCount = selCommand.ExecuteScalar
         Else
 
-            ChatTable = 0
+            chatCount = 0
         End If
 
 
@@ -1032,7 +1032,7 @@ out:
         mmDBCon.Dispose()
         mmDBCon = Nothing
 
-        Return ChatTable
+        Return chatCount
 
 
     End Function
@@ -1109,7 +1109,7 @@ out:
         Dim selCommand As SQLiteCommand
         Dim mmDBCon As SQLiteConnection
         Dim SessionBody As String
-        Dim times2readable As Long
+        Dim create_time As Long
         Dim last_time As Long
 
         Try
@@ -1128,16 +1128,16 @@ out:
                 Dim RcdCount As Integer = 0
                 While myReader.Read
                     RcdCount += 1
-                    times2readable = myReader("CreateTime")
+                    create_time = myReader("CreateTime")
 
                     If last_time = 0 Then
-                        SessionBody = SessionBody & "<div class='send_receive_time'>" & TimeStampFormat(times2readable) & "</div>"
-                        last_time = times2readable
+                        SessionBody = SessionBody & "<div class='send_receive_time'>" & TimeStampFormat(create_time) & "</div>"
+                        last_time = create_time
 
                     Else
-                        If times2readable - last_time > 120 Then
-                            SessionBody = SessionBody & "<div class='send_receive_time'>" & TimeStampFormat(times2readable) & "</div>"
-                            last_time = times2readable
+                        If create_time - last_time > 120 Then
+                            SessionBody = SessionBody & "<div class='send_receive_time'>" & TimeStampFormat(create_time) & "</div>"
+                            last_time = create_time
                         End If
 
                     End If
@@ -1473,19 +1473,19 @@ out:
         Dim increment As Double
         Dim nickname As String
         Dim session_count As String
-        Dim lefts As Double
+        Dim text_top As Double
         Dim ntext As String = e.Node.Text
         Dim MyFont As Font = e.Node.TreeView.Font
         lastpos = ntext.LastIndexOf("(")
-        Dim sessionLen As Integer = ntext.LastIndexOf(")")
+        Dim closepos As Integer = ntext.LastIndexOf(")")
         nickname = ntext.Substring(0, lastpos + 1)
-        session_count = ntext.Substring(lastpos + 1, (sessionLen - lastpos - 1))
-        lefts = e.Bounds.Top + (e.Bounds.Height - MyFont.Height) / 2
-        e.Graphics.DrawString(nickname, MyFont, SystemBrushes.WindowText, e.Bounds.Left, lefts)
+        session_count = ntext.Substring(lastpos + 1, (closepos - lastpos - 1))
+        text_top = e.Bounds.Top + (e.Bounds.Height - MyFont.Height) / 2
+        e.Graphics.DrawString(nickname, MyFont, SystemBrushes.WindowText, e.Bounds.Left, text_top)
         increment = e.Graphics.MeasureString(nickname, MyFont).Width - e.Graphics.MeasureString("(", MyFont).Width / 2
-        e.Graphics.DrawString(session_count, MyFont, New SolidBrush(Color.Blue), e.Bounds.Left + increment + 2, lefts)
+        e.Graphics.DrawString(session_count, MyFont, New SolidBrush(Color.Blue), e.Bounds.Left + increment + 2, text_top)
         increment += e.Graphics.MeasureString(session_count, MyFont).Width
-        e.Graphics.DrawString(")", MyFont, SystemBrushes.WindowText, e.Bounds.Left + increment, lefts)
+        e.Graphics.DrawString(")", MyFont, SystemBrushes.WindowText, e.Bounds.Left + increment, text_top)
     End Sub
 
     Private Sub tvFriends_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -1587,7 +1587,7 @@ out:
 
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnManualMode.Click
+    Private Sub btnManualMode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnManualMode.Click
         iWeMode = 2
         Panel0.Visible = False
         showPanel1(iWeMode)
@@ -1763,7 +1763,7 @@ out:
     End Sub
     Private Function copyFromPhone(ByVal sourceOnPhone As String, ByVal destinationOnComputer As String) As Boolean
         Dim Results(8191) As Byte
-        Dim strReadBytes As Boolean = False
+        Dim copied As Boolean = False
 
         If File.Exists(destinationOnComputer) Then
             Try
@@ -1790,9 +1790,9 @@ out:
                 End While
                 phoneFile.Close()
                 OutFile.Close()
-                strReadBytes = True
+                copied = True
             Catch ex As Exception
-                strReadBytes = False
+                copied = False
                 If phoneFile IsNot Nothing Then phoneFile.Close()
                 If OutFile IsNot Nothing Then OutFile.Close()
             Finally
@@ -1801,7 +1801,7 @@ out:
 
         End If
 
-        copyFromPhone = strReadBytes
+        copyFromPhone = copied
     End Function
 
     Private Function FixPhoneFilename(ByVal aName As String) As String
@@ -2038,7 +2038,7 @@ out:
         Dim increment As Double
         Dim nickname As String
         Dim session_count As String
-        Dim lefts As Double
+        Dim text_top As Double
         Dim Reg_pg As New Regex("(.*)\(([0-9]+)\)")
         Dim ntext As String = e.Node.Text
         Dim ms As MatchCollection = Reg_pg.Matches(ntext)
@@ -2050,17 +2050,17 @@ out:
         Next
 
         Dim MyFont As Font = e.Node.TreeView.Font
-        lefts = e.Bounds.Top + (e.Bounds.Height - MyFont.Height) / 2
+        text_top = e.Bounds.Top + (e.Bounds.Height - MyFont.Height) / 2
         If matched Then
-            e.Graphics.DrawString(nickname, MyFont, SystemBrushes.WindowText, e.Bounds.Left, lefts)
+            e.Graphics.DrawString(nickname, MyFont, SystemBrushes.WindowText, e.Bounds.Left, text_top)
             increment = e.Graphics.MeasureString(nickname, MyFont).Width
-            e.Graphics.DrawString("(", MyFont, SystemBrushes.WindowText, e.Bounds.Left + increment, lefts)
+            e.Graphics.DrawString("(", MyFont, SystemBrushes.WindowText, e.Bounds.Left + increment, text_top)
             increment = e.Graphics.MeasureString(nickname, MyFont).Width + e.Graphics.MeasureString("(", MyFont).Width / 2
-            e.Graphics.DrawString(session_count, MyFont, New SolidBrush(Color.Blue), e.Bounds.Left + increment + 2, lefts)
+            e.Graphics.DrawString(session_count, MyFont, New SolidBrush(Color.Blue), e.Bounds.Left + increment + 2, text_top)
             increment += e.Graphics.MeasureString(session_count, MyFont).Width
-            e.Graphics.DrawString(")", MyFont, SystemBrushes.WindowText, e.Bounds.Left + increment, lefts)
+            e.Graphics.DrawString(")", MyFont, SystemBrushes.WindowText, e.Bounds.Left + increment, text_top)
         Else
-            e.Graphics.DrawString(ntext, MyFont, SystemBrushes.WindowText, e.Bounds.Left, lefts)
+            e.Graphics.DrawString(ntext, MyFont, SystemBrushes.WindowText, e.Bounds.Left, text_top)
         End If
     End Sub
 
@@ -2107,19 +2107,19 @@ out:
         Dim increment As Double
         Dim nickname As String
         Dim session_count As String
-        Dim lefts As Double
+        Dim text_top As Double
         Dim ntext As String = e.Node.Text
         Dim MyFont As Font = e.Node.TreeView.Font
         lastpos = ntext.LastIndexOf("(")
-        Dim sessionLen As Integer = ntext.LastIndexOf(")")
+        Dim closepos As Integer = ntext.LastIndexOf(")")
         nickname = ntext.Substring(0, lastpos + 1)
-        session_count = ntext.Substring(lastpos + 1, (sessionLen - lastpos - 1))
-        lefts = e.Bounds.Top + (e.Bounds.Height - MyFont.Height) / 2
-        e.Graphics.DrawString(nickname, MyFont, SystemBrushes.WindowText, e.Bounds.Left, lefts)
+        session_count = ntext.Substring(lastpos + 1, (closepos - lastpos - 1))
+        text_top = e.Bounds.Top + (e.Bounds.Height - MyFont.Height) / 2
+        e.Graphics.DrawString(nickname, MyFont, SystemBrushes.WindowText, e.Bounds.Left, text_top)
         increment = e.Graphics.MeasureString(nickname, MyFont).Width - e.Graphics.MeasureString("(", MyFont).Width / 2
-        e.Graphics.DrawString(session_count, MyFont, New SolidBrush(Color.Blue), e.Bounds.Left + increment + 2, lefts)
+        e.Graphics.DrawString(session_count, MyFont, New SolidBrush(Color.Blue), e.Bounds.Left + increment + 2, text_top)
         increment += e.Graphics.MeasureString(session_count, MyFont).Width
-        e.Graphics.DrawString(")", MyFont, SystemBrushes.WindowText, e.Bounds.Left + increment, lefts)
+        e.Graphics.DrawString(")", MyFont, SystemBrushes.WindowText, e.Bounds.Left + increment, text_top)
     End Sub
 
     Private Sub bwShowExistedInfo_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bwShowExistedInfo.DoWork
@@ -2173,7 +2173,7 @@ out:
         End If
 
     End Sub
-    Private Sub Analyser_AanalysisEvent(ByVal steps As Integer) Handles Analyser.AanalysisEvent
+    Private Sub Analyser_AanalysisEvent(ByVal steps As Integer) Handles Analyser.AnalysisEvent
         bwRecovery.ReportProgress(first_stage + steps * 10)
     End Sub
 

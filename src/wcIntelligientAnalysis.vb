@@ -10,7 +10,7 @@ Public Class wcIntelligientAnalysis
     Private FilePath As String
     Private commercial_id As String() = {"newsapp"}
     Private commercial_signature As String() = {"<mmreader>"}
-    Event AanalysisEvent(ByVal steps As Integer)
+    Event AnalysisEvent(ByVal steps As Integer)
     Public Sub New(ByVal RR As RecoveryResult, ByVal DB As String)
         Dim rcrdCnt As Integer
         xmlPageSet = RR.xmlPgSet
@@ -34,19 +34,19 @@ Public Class wcIntelligientAnalysis
     ''' </summary>
     Public Function Analysis()
         typeAnalysis()
-        RaiseEvent AanalysisEvent(1)
+        RaiseEvent AnalysisEvent(1)
         commercialAnalysis()
-        RaiseEvent AanalysisEvent(2)
+        RaiseEvent AnalysisEvent(2)
         timeAnalysis()
-        RaiseEvent AanalysisEvent(3)
+        RaiseEvent AnalysisEvent(3)
         contactAnalysis1()
-        RaiseEvent AanalysisEvent(4)
+        RaiseEvent AnalysisEvent(4)
         contactAnalysis3()
-        RaiseEvent AanalysisEvent(5)
+        RaiseEvent AnalysisEvent(5)
         contactAnalysis2()
-        RaiseEvent AanalysisEvent(6)
+        RaiseEvent AnalysisEvent(6)
         contactAnalysis4()
-        RaiseEvent AanalysisEvent(7)
+        RaiseEvent AnalysisEvent(7)
 
     End Function
     ''' <summary>
