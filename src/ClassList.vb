@@ -38,7 +38,7 @@ Public Class clsRecord
         Dim xmlattr As Xml.XmlAttribute
 
         xmlattr = xmldoc.CreateAttribute("freeblock")
-        xmlattr.Value = CInt(freeblock)
+        xmlattr.Value = freeblock
         xmlrecord.Attributes.Append(xmlattr)
         ' Index 0 is skipped, so only slots 1 to sUbound reach the XML.
         For i As Integer = 1 To UBound(sHeader)
@@ -64,7 +64,7 @@ Public Class fileByteProcessor
     Private pg_sz As Integer
     Private pg_count As Integer
     Public Sub New(ByVal fn As String)
-        Dim sqlite_file_hdr(255) As Byte ' 100-byte The database file header. The database file header is only present in database page 1.
+        Dim sqlite_file_hdr() As Byte ' 100-byte The database file header. The database file header is only present in database page 1.
         Filename = fn
 
         ' file stream stores the unformatted binary data .
@@ -76,7 +76,7 @@ Public Class fileByteProcessor
         pg_sz = sqlite_file_hdr(16) * 256 + sqlite_file_hdr(17)
         ' The page count is the big-endian four-byte value at offsets 28 to 31; bytes 00 00 01 00
         ' give 256.
-        pg_count = CInt(sqlite_file_hdr(28)) * 256 * 256 * 256 + CInt(sqlite_file_hdr(29)) * 256 * 256 + CInt(sqlite_file_hdr(30)) * 256 + CInt(sqlite_file_hdr(31))
+        pg_count = sqlite_file_hdr(28) * 256 * 256 * 256 + sqlite_file_hdr(29) * 256 * 256 + sqlite_file_hdr(30) * 256 + sqlite_file_hdr(31)
     End Sub
     Public Function getPageSize() As Integer
         Return pg_sz
@@ -88,8 +88,7 @@ Public Class fileByteProcessor
     ''' The whole page is read just to return its first byte.
     ''' </summary>
     Public Function getPageType(ByVal pg_nbr As Integer) As Short
-        Dim hdrbt(0) As Byte
-        hdrbt = readPageBytes(pg_nbr)
+        Dim hdrbt() As Byte = readPageBytes(pg_nbr)
         Return hdrbt(0)
     End Function
 
@@ -104,19 +103,19 @@ Public Class fileByteProcessor
     ''' The 16-byte digest of the UTF-8 bytes becomes 32 lowercase hex characters.
     ''' </summary>
     Public Shared Function GetMd5Hash(ByVal input As String) As String
-        ' Step 1 : Create a MD5 .NET Object
+        ' Create a MD5 .NET Object
         Dim md5Hash As MD5 = MD5.Create()
-        ' Step 2 : Create a Byte Array ( UTF8 -> Bytes )
+        ' Create a Byte Array ( UTF8 -> Bytes )
         Dim data() As Byte = md5Hash.ComputeHash(Encoding.UTF8.GetBytes(input))
-        ' Step 3 : Create String Builder to Iterate Byte Array
+        ' Create String Builder to Iterate Byte Array
         Dim sBuilder As New StringBuilder()
 
         Dim i As Integer
         For i = 0 To data.Length - 1
-            ' Step 4 : Convert Each Byte to Hex String
+            ' Convert Each Byte to Hex String
             sBuilder.Append(data(i).ToString("x2"))
         Next i
-        ' Step 5 : Return MD5 Hash
+        ' Return MD5 Hash
 
         Return sBuilder.ToString()
     End Function
@@ -164,7 +163,7 @@ Public Class fileByteProcessor
 
         getPgInfo = New clsPageInfo
         ' After the 100 byte file header at the beginning and file. Each btree page contains eight header
-        getPgInfo.page_type = CInt(fb(Startpos)) 'One byte Flag indicating the type of page. (interior or Leaf page of Table or index)
+        getPgInfo.page_type = fb(Startpos) 'One byte Flag indicating the type of page. (interior or Leaf page of Table or index)
         ' 2-byte integer giving the offset in the page to the start of the first freeblock, or zero if there are no freeblocks
         getPgInfo.freeblock_pos = eval_byte_int(fb, Startpos + 1, 2)
         ' 2 -byte integer giving the number of cells on the page 
@@ -173,7 +172,7 @@ Public Class fileByteProcessor
         ' A zero value for this integer is interpreted as 65536.
         getPgInfo.cell_area_pos = eval_byte_int(fb, Startpos + 5, 2)
         'A 1-byte integer giving the number of fragmented free bytes within the cell content area.
-        getPgInfo.fragmented_bytes = CInt(fb(Startpos + 7))
+        getPgInfo.fragmented_bytes = fb(Startpos + 7)
         ' The four byte page number. This value is only present in interior btree pages
         getPgInfo.right_most_pointer = eval_byte_int(fb, Startpos + 8, 4)
     End Function
@@ -184,7 +183,7 @@ Public Class fileByteProcessor
         Dim int_element As Long = 0
         While (bt_ind < len_int)
             ' Bytes are combined most significant first; 0x01 0x02 gives 258.
-            int_element = int_element * 256 + CLng(fb(Startpos + bt_ind))
+            int_element = int_element * 256 + fb(Startpos + bt_ind)
             bt_ind = bt_ind + 1
         End While
         Return int_element
@@ -222,7 +221,7 @@ Public Class fileByteProcessor
     End Function
     Public Shared Function Eval_varint(ByVal fb() As Byte, ByVal Startpos As Long) As Long
         If (fb(Startpos) >= 0 And fb(Startpos) < &H80) Then
-            Return CLng(fb(Startpos))
+            Return fb(Startpos)
         End If
         ' For a two-byte varint, 0x81 0x00 gives (1 * 128) + 0 = 128.
         Return ((CLng(fb(Startpos)) - 128) << (7 * len_varint(fb, Startpos + 1))) + Eval_varint(fb, Startpos + 1)

@@ -39,10 +39,7 @@ Public Class RecoveryResult
 
     Public Function getPage(pg_nbr As Long) As Xml.XmlElement
        Try
-            Dim nodePg As Xml.XmlElement
-
-            nodePg = CType(xmlPgSet.SelectSingleNode("/pageset/page[@pg_nbr=" & CStr(pg_nbr) & "]"), Xml.XmlElement)
-            Return nodePg
+            Return CType(xmlPgSet.SelectSingleNode("/pageset/page[@pg_nbr=" & CStr(pg_nbr) & "]"), Xml.XmlElement)
         Catch ex As Exception
             Return Nothing
         End Try

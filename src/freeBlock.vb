@@ -260,7 +260,6 @@ Public Class freeBlock
         Dim dateTmp As DateTime
         Dim msgTmp As String
         Dim dtStart As New System.DateTime(1970, 1, 1, 0, 0, 0)
-        Dim dtStart10 As DateTime = dtStart
         If dataContent(6) = 2 Then
             senderTmp = "我"
         Else
@@ -272,7 +271,7 @@ Public Class freeBlock
             End If
         End If
         ' Field 4 is seconds after 1970-01-01. No time zone conversion is applied.
-        dateTmp = dtStart10.AddSeconds(dataContent(4))
+        dateTmp = dtStart.AddSeconds(dataContent(4))
         cTime = dateTmp.ToString("yyyy-MM-dd HH:mm:ss")
         If CLng(dataContent(8)) = 1 And dataContent(5).IndexOf(":") > 0 Then
             msgTmp = dataContent(5).Substring(dataContent(5).IndexOf(":") + 1)

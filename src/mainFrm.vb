@@ -105,11 +105,9 @@ Public Class mainFrm
             End Try
         End Function
 
-        Private Function convertAud2Amr(ByVal Filepath As String) As String
-            Dim originalAmrPath As String = Filepath
-
+        Private Function convertAud2Amr(ByVal audPath As String) As String
             Try
-                Dim aud As Stream = File.Open(originalAmrPath, FileMode.Open)
+                Dim aud As Stream = File.Open(audPath, FileMode.Open)
                 Dim aud_byte(aud.Length + 6) As Byte
                 aud_byte(0) = &H23
                 aud_byte(1) = &H21
@@ -118,11 +116,10 @@ Public Class mainFrm
                 aud_byte(4) = &H52
                 aud_byte(5) = &HA
                 aud.Read(aud_byte, 6, aud.Length)
-                Dim utf8 As System.Text.Encoding = System.Text.Encoding.Default
                 aud.Close()
                 aud = Nothing
 
-                Dim amrpath As String = originalAmrPath
+                Dim amrpath As String = audPath
                 amrpath = amrpath.Substring(amrpath.LastIndexOf("\") - 32)
                 amrpath = amrpath.Replace("\", "")
                 amrpath = Environment.GetEnvironmentVariable("TEMP") & "\workingdir\" & amrpath.Replace(".aud", ".amr")
@@ -331,8 +328,8 @@ Public Class mainFrm
 
             Record_len = fileByteProcessor.Eval_varint(fb, Startpos)
             Dim bytelen_1 As Long = fileByteProcessor.len_varint(fb, Startpos)
-            RowId = fileByteProcessor.Eval_varint(fb, Startpos + fileByteProcessor.len_varint(fb, Startpos))
-            Dim bytelen_2 As Long = fileByteProcessor.len_varint(fb, Startpos + fileByteProcessor.len_varint(fb, Startpos))
+            RowId = fileByteProcessor.Eval_varint(fb, Startpos + bytelen_1)
+            Dim bytelen_2 As Long = fileByteProcessor.len_varint(fb, Startpos + bytelen_1)
 
             Local_Size = Localsize(Record_len)
 
@@ -342,7 +339,7 @@ Public Class mainFrm
             Else
                 Overflow = 0
             End If
-            Return Process_record(fb, Startpos + fileByteProcessor.len_varint(fb, Startpos) + fileByteProcessor.len_varint(fb, Startpos + fileByteProcessor.len_varint(fb, Startpos)), Record_len, Local_Size, Overflow, pg_nbr)
+            Return Process_record(fb, Startpos + bytelen_1 + bytelen_2, Record_len, Local_Size, Overflow, pg_nbr)
         Catch ex As Exception
             Return ""
         End Try
@@ -877,8 +874,7 @@ out:
 
 
     Private Function analyseSessionFile(ByVal sessionFile As String, ByVal wcMD5 As String) As String
-        Dim fp As String = sessionFile
-        Dim sessionStream As Stream = File.Open(fp, FileMode.Open)
+        Dim sessionStream As Stream = File.Open(sessionFile, FileMode.Open)
         Dim fb(sessionStream.Length) As Byte
         sessionStream.Read(fb, 0, sessionStream.Length)
         sessionStream.Close()
@@ -1336,8 +1332,7 @@ out:
                 End If
 
             ElseIf msgType = 47 Then
-                Dim emo_str As String = "<img style='cursor:pointer' onclick='alert(" & Chr(34) & "iWe 无法播放表情！" & Chr(34) & ")' src='" & Application.StartupPath & "\emo_noplay.png' />"
-                Return emo_str
+                Return "<img style='cursor:pointer' onclick='alert(" & Chr(34) & "iWe 无法播放表情！" & Chr(34) & ")' src='" & Application.StartupPath & "\emo_noplay.png' />"
             ElseIf msgType = 34 Then
                 Dim aud_loc As String = currentWcPath & "\Audio\" & fileByteProcessor.GetMd5Hash(userName) & "\" & msgID & ".aud"
 
@@ -1501,8 +1496,6 @@ out:
     Private WithEvents Analyser As wcIntelligientAnalysis
 
     Private Sub chromeBrowser_PropertyChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs) Handles chromeBrowser.PropertyChanged
-        Dim browserControl = DirectCast(sender, CefSharp.BrowserCore)
-
         Select Case e.PropertyName
             Case "IsBrowserInitialized"
             Case "Title"
@@ -1524,10 +1517,10 @@ out:
         Dim reg As regWindow = New regWindow
         iPhoneInterface = New iPhone(AddressOf iPhoneConnected_EventHandler, AddressOf iPhoneDisconnected_EventHandler)
 
-        '1.Check Registered
+        'Check Registered
         isRegistered = reg.check_reg
 
-        '2.Need Browser
+        'Need Browser
         chromeBrowser = New CefSharp.WinForms.WebView("", New CefSharp.BrowserSettings)
 
         recycleBrowser = New CefSharp.WinForms.WebView("", New CefSharp.BrowserSettings)

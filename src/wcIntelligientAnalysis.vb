@@ -92,9 +92,7 @@ Public Class wcIntelligientAnalysis
             MsgBox(ex.Message)
         End Try
     End Function
-    Private Sub getChatRoomUserName(ByVal analysis_index As Integer)
-        Dim ai As Integer
-        ai = analysis_index
+    Private Sub getChatRoomUserName(ByVal ai As Integer)
         Dim pageNode As System.Xml.XmlElement = xmlPageSet.SelectSingleNode("/pageset/page[@pg_nbr=" & wcRecover.wcPgAnalysis(ai).pg_nbr & "]")
         For Each xmlRcrd As System.Xml.XmlElement In pageNode.ChildNodes
             Dim contact_reg As New System.Text.RegularExpressions.Regex(".*tousername *= *""([^""]+)@chatroom"".*")
@@ -478,7 +476,7 @@ NextPage:
             tb_friend.Connection = db
             ' The array is sized from this count, so the count and the select below must return
             ' the same rows.
-            Dim lex_users(CInt(tb_friend.ExecuteScalar - 1)) As wcUserInfo
+            Dim lex_users(tb_friend.ExecuteScalar - 1) As wcUserInfo
             tb_friend.CommandText = "select * from Friend where LastChatTime>0"
             Dim users As System.Data.SQLite.SQLiteDataReader = tb_friend.ExecuteReader
             Dim users_cntr As Integer = 0

@@ -18,6 +18,6 @@ Public Class wcPageAnalysis
     Public chain_next As Integer ' 0 not chained, -1 end of a chain, else the next page's index
 
     Public Function Clone() As wcPageAnalysis
-        Return CType(MemberwiseClone(), wcPageAnalysis)
+        Return MemberwiseClone()
     End Function
 End Class

@@ -3,11 +3,6 @@
 Namespace CefSharp
     Public Class BrowserSettings
     End Class
-
-    ''' <summary>The browser state whose changes WebView.PropertyChanged reports, as the sender.</summary>
-    Public Class BrowserCore
-        Public Property Address As String
-    End Class
 End Namespace
 
 Namespace CefSharp.WinForms
@@ -16,7 +11,6 @@ Namespace CefSharp.WinForms
         Implements System.ComponentModel.INotifyPropertyChanged
 
         Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
-        Private ReadOnly core As New BrowserCore
         Private ReadOnly jsObjects As New Collections.Generic.Dictionary(Of String, Object)
 
         Public Sub New(ByVal address As String, ByVal settings As BrowserSettings)
@@ -27,9 +21,8 @@ Namespace CefSharp.WinForms
         End Sub
 
         Public Sub Load(ByVal url As String)
-            core.Address = url
             Text = If(File.Exists(url), File.ReadAllText(url), "")
-            RaiseEvent PropertyChanged(core, New System.ComponentModel.PropertyChangedEventArgs("Address"))
+            RaiseEvent PropertyChanged(Me, New System.ComponentModel.PropertyChangedEventArgs("Address"))
         End Sub
 
         Public Sub LoadHtml(ByVal html As String)
